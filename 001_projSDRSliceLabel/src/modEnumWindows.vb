@@ -1,6 +1,16 @@
 Module modEnumWindows
 	Private errMessage As String
 
+	''' <summary>
+	''' A window's edges in screen coordinates, as GetWindowRect fills them.
+	''' </summary>
+	Public Structure RECT
+		Dim Left As Integer
+		Dim Top As Integer
+		Dim Right As Integer
+		Dim Bottom As Integer
+	End Structure
+
 	Friend Structure strucWindowInfo
 		Dim hWnd As IntPtr
 		Dim Title As String
@@ -10,6 +20,7 @@ Module modEnumWindows
 	Public Declare Auto Function GetWindowText Lib "user32" Alias "GetWindowText" (ByVal hWnd As IntPtr, ByVal lpClassName As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
 	Public Declare Function IsWindowVisible Lib "user32" Alias "IsWindowVisible" (ByVal hwnd As IntPtr) As Boolean
 	Public Declare Function IsIconic Lib "user32" Alias "IsIconic" (ByVal hwnd As IntPtr) As Boolean
+	Public Declare Function GetWindowRect Lib "user32" Alias "GetWindowRect" (ByVal hWnd As IntPtr, ByRef lpRect As RECT) As Boolean
 	Public Delegate Function MyDelegateCallBack(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
 	Dim WindowList As New Collections.ArrayList
 	Friend VisibleWindows() As strucWindowInfo
