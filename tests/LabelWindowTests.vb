@@ -81,7 +81,7 @@ Public Class LabelWindowTests
     End Sub
 
     <Fact>
-    Sub EditedLabelColorIsSavedAndShownOnTheSlice()
+    Sub EditedLabelsAreSavedAndShownOnTheSlice()
         FreshStart()
         Dim frm As frmSliceLabels = OpenLabelWindow()
         SSDR.ParseLine("S1|slice 0 in_use=1 RF_frequency=1.81 mode=CW index_letter=A")
@@ -89,12 +89,16 @@ Public Class LabelWindowTests
         Dim firstLabelBack As Color
         Dim editor As New Timer With {.Interval = 100}
         Dim picker As New Timer With {.Interval = 100}
+        Dim confirm As New Timer With {.Interval = 100}
         AddHandler editor.Tick, Sub()
                                     Dim dlg As dlgEditLabels = Application.OpenForms.OfType(Of dlgEditLabels).FirstOrDefault
                                     If dlg Is Nothing Then Return
                                     editor.Stop()
                                     firstRow = dlg.gridSliceLabels.Rows(0).Cells(0).FormattedValue & " " & dlg.gridSliceLabels.Rows(0).Cells(2).Value
                                     firstLabelBack = dlg.gridSliceLabels.Rows(0).Cells(3).Style.BackColor
+                                    confirm.Start()
+                                    dlg.gridSliceLabels.Rows(1).Selected = True
+                                    dlg.btnDelete.PerformClick()
                                     picker.Start()
                                     GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg.gridSliceLabels, {New DataGridViewCellEventArgs(4, 0)})
                                     dlg.btnSave.PerformClick()
@@ -106,11 +110,18 @@ Public Class LabelWindowTests
                                     colors.lstColors.SelectedItem = "Tomato"
                                     colors.btnOK.PerformClick()
                                 End Sub
+        AddHandler confirm.Tick, Sub()
+                                     Dim yes As Button = Application.OpenForms.OfType(Of Form).SelectMany(Function(f) f.Controls.OfType(Of Button)).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
+                                     If yes Is Nothing Then Return
+                                     confirm.Stop()
+                                     yes.PerformClick()
+                                 End Sub
         editor.Start()
         frm.mnuEditLabels.PerformClick()
         Assert.Equal("1.8 CW", firstRow)
         Assert.Equal(Color.Blue, firstLabelBack)
         Assert.Contains("1.8,1.84,CW,160m CW,Tomato,Blue", IO.File.ReadAllLines(SliceLabelsFileName))
+        Assert.DoesNotContain("1.84,1.85,DIGU,160m Digital,Black,LightGreen", IO.File.ReadAllLines(SliceLabelsFileName))
         Assert.Equal("160m CW", frm.Slices(0).Text)
         Assert.Equal(Color.Tomato, frm.Slices(0).ForeColor)
         frm.Close()

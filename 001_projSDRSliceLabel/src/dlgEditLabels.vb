@@ -30,7 +30,7 @@ Public Class dlgEditLabels
         If MsgBox("Deleted selected label?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "CONFIRM DLETE") = MsgBoxResult.Yes Then
             ' Whole selected rows only. Nothing reaches the file until Save.
             For Each row As DataGridViewRow In gridSliceLabels.SelectedRows
-                gridSliceLabels.Rows.Remove(row)
+                bsLabelData.Remove(row.DataBoundItem)
             Next
         End If
     End Sub

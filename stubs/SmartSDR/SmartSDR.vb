@@ -19,7 +19,7 @@ Module SmartSDR
     Private ReadOnly Slices As New SortedDictionary(Of String, Slice)
     Private ReadOnly Clients As New List(Of Net.Sockets.TcpClient)
     Private WithEvents Window As New Form
-    Private ReadOnly Status As New Label With {.Dock = DockStyle.Fill, .Font = New Font(FontFamily.GenericMonospace, 11)}
+    Private ReadOnly Status As New Label With {.Dock = DockStyle.Fill, .Font = New Font(FontFamily.GenericMonospace, 9)}
 
     Sub Main()
         For index As Integer = 0 To 7
