@@ -79,15 +79,16 @@ Public Class frmSliceLabels
     Private Sub ShowSlice(index As Integer, state As SliceChangedEventArgs)
         Dim info As New strucSliceLabel
         Dim lbl As SliceLabel
-        Dim row As DataRow = Nothing
         info.Initialize(index)
-        If state IsNot Nothing AndAlso state.Active Then row = FindLabelRow(state.Frequency, state.Mode)
         If state Is Nothing OrElse Not state.Active Then
             lbl = New SliceLabel(info.SliceLetter, info.Text, info.BackColor, info.ForeColor)
-        ElseIf row Is Nothing Then
-            lbl = New SliceLabel(info.SliceLetter)
         Else
-            lbl = New SliceLabel(info.SliceLetter, GetDBstring(row(ColumnNames(ColumnIndices.LabelText))), NamedColor(row(ColumnNames(ColumnIndices.BackgroundColor))), NamedColor(row(ColumnNames(ColumnIndices.TextColor))))
+            Dim row As DataRow = FindLabelRow(state.Frequency, state.Mode)
+            If row Is Nothing Then
+                lbl = New SliceLabel(info.SliceLetter)
+            Else
+                lbl = New SliceLabel(info.SliceLetter, GetDBstring(row(ColumnNames(ColumnIndices.LabelText))), NamedColor(row(ColumnNames(ColumnIndices.BackgroundColor))), NamedColor(row(ColumnNames(ColumnIndices.TextColor))))
+            End If
         End If
         lbl.SetBounds(0, index * 20, 140, 20)
         For Each child As Control In lbl.Controls

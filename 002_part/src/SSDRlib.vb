@@ -123,8 +123,9 @@ Public Class SSDRlib
             End Select
         Next
         RaiseEvent SliceChanged(Me, New SliceChangedEventArgs With {.Slice = state.Letter, .Frequency = state.Frequency, .Mode = state.Mode, .Active = state.Active})
-        If state.Tx AndAlso state.Active AndAlso BandName(state.Frequency) <> TxBand Then
-            TxBand = BandName(state.Frequency)
+        Dim band As String = BandName(state.Frequency)
+        If state.Tx AndAlso state.Active AndAlso band <> TxBand Then
+            TxBand = band
             RaiseEvent TransmitSliceBandChanged(Me, New TransmitSliceBandChangedEventArgs With {.Slice = state.Letter, .Band = TxBand})
         End If
     End Sub

@@ -147,8 +147,9 @@ Module SmartSDR
                     s.Mode = words(3).ToUpper
                     changed.Add(s)
                 Case "tx"
+                    Dim tx As Slice = Slices(words(1).ToUpper)
                     For Each s As Slice In Slices.Values
-                        If s.Tx <> (s.Index = Slices(words(1).ToUpper).Index) Then
+                        If s.Tx <> (s Is tx) Then
                             s.Tx = Not s.Tx
                             changed.Add(s)
                         End If
