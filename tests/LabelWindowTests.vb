@@ -87,6 +87,8 @@ Public Class LabelWindowTests
         SSDR.ParseLine("S1|slice 0 in_use=1 RF_frequency=1.81 mode=CW index_letter=A")
         Dim firstRow As String = Nothing
         Dim firstLabelBack As Color
+        Dim newRowClickFault As Exception = Nothing
+        Dim pickers As Integer
         Dim editor As New Timer With {.Interval = 100}
         Dim picker As New Timer With {.Interval = 100}
         Dim confirm As New Timer With {.Interval = 100}
@@ -96,19 +98,27 @@ Public Class LabelWindowTests
                                     editor.Stop()
                                     firstRow = dlg.gridSliceLabels.Rows(0).Cells(0).FormattedValue & " " & dlg.gridSliceLabels.Rows(0).Cells(2).Value
                                     firstLabelBack = dlg.gridSliceLabels.Rows(0).Cells(3).Style.BackColor
+                                    dlg.gridSliceLabels.Rows(0).Cells(3).Value = "160m CW, QRP"
                                     confirm.Start()
                                     dlg.gridSliceLabels.Rows(1).Selected = True
                                     dlg.btnDelete.PerformClick()
                                     picker.Start()
-                                    GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg.gridSliceLabels, {New DataGridViewCellEventArgs(4, 0)})
+                                    Dim cellClick As Reflection.MethodInfo = GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                    cellClick.Invoke(dlg.gridSliceLabels, {New DataGridViewCellEventArgs(4, 0)})
+                                    newRowClickFault = Record.Exception(Sub() cellClick.Invoke(dlg.gridSliceLabels, {New DataGridViewCellEventArgs(5, dlg.gridSliceLabels.NewRowIndex)}))
                                     dlg.btnSave.PerformClick()
                                 End Sub
         AddHandler picker.Tick, Sub()
                                     Dim colors As ColorPicker = Application.OpenForms.OfType(Of ColorPicker).FirstOrDefault
                                     If colors Is Nothing Then Return
-                                    picker.Stop()
-                                    colors.lstColors.SelectedItem = "Tomato"
-                                    colors.btnOK.PerformClick()
+                                    pickers += 1
+                                    If pickers = 1 Then
+                                        colors.lstColors.SelectedItem = "Tomato"
+                                        colors.btnOK.PerformClick()
+                                    Else
+                                        picker.Stop()
+                                        colors.Close()
+                                    End If
                                 End Sub
         AddHandler confirm.Tick, Sub()
                                      Dim yes As Button = Application.OpenForms.OfType(Of Form).SelectMany(Function(f) f.Controls.OfType(Of Button)).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
@@ -120,9 +130,13 @@ Public Class LabelWindowTests
         frm.mnuEditLabels.PerformClick()
         Assert.Equal("1.8 CW", firstRow)
         Assert.Equal(Color.Blue, firstLabelBack)
-        Assert.Contains("1.8,1.84,CW,160m CW,Tomato,Blue", IO.File.ReadAllLines(SliceLabelsFileName))
-        Assert.DoesNotContain("1.84,1.85,DIGU,160m Digital,Black,LightGreen", IO.File.ReadAllLines(SliceLabelsFileName))
-        Assert.Equal("160m CW", frm.Slices(0).Text)
+        picker.Stop()
+        Assert.Null(newRowClickFault)
+        Assert.Equal(2, pickers)
+        Dim saved As DataTable = Nothing
+        Assert.True(LoadSliceLabelsData(SliceLabelsFileName, saved))
+        Assert.Equal({"1.8,1.84,CW,160m CW, QRP,Tomato,Blue", "1.843,2,SSB,160m Phone,Black,Yellow"}, saved.Rows.Cast(Of DataRow).Take(2).Select(Function(r) String.Join(",", r.ItemArray)))
+        Assert.Equal("160m CW, QRP", frm.Slices(0).Text)
         Assert.Equal(Color.Tomato, frm.Slices(0).ForeColor)
         frm.Close()
     End Sub

@@ -28,9 +28,9 @@ Public Class dlgEditLabels
 
     Private Sub btnDelete_MouseUp(sender As Object, e As EventArgs) Handles btnDelete.Click
         If MsgBox("Deleted selected label?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "CONFIRM DLETE") = MsgBoxResult.Yes Then
-            ' Whole selected rows only. Nothing reaches the file until Save.
+            ' Whole selected rows only, not the blank new row. Nothing reaches the file until Save.
             For Each row As DataGridViewRow In gridSliceLabels.SelectedRows
-                bsLabelData.Remove(row.DataBoundItem)
+                If Not row.IsNewRow Then bsLabelData.Remove(row.DataBoundItem)
             Next
         End If
     End Sub
@@ -128,7 +128,7 @@ Public Class dlgEditLabels
                     Case Is = 4
                         ' An empty text colour cell starts the picker at black. An empty
                         ' background colour cell starts it at white.
-                        If IsDBNull(Me.gridSliceLabels.Rows(e.RowIndex).Cells(4).Value) Then
+                        If IsDBNull(Me.gridSliceLabels.Rows(e.RowIndex).Cells(4).Value) OrElse IsNothing(Me.gridSliceLabels.Rows(e.RowIndex).Cells(4).Value) Then
                             clrPicker.SelectedColor = Color.Black
                         Else
                             clrPicker.SelectedColor = Color.FromName(Me.gridSliceLabels.Rows(e.RowIndex).Cells(4).Value)
@@ -141,7 +141,7 @@ Public Class dlgEditLabels
                             Me.gridSliceLabels.Rows(e.RowIndex).Cells(3).Style.ForeColor = clrPicker.SelectedColor
                         End If
                     Case Is = 5
-                        If IsDBNull(Me.gridSliceLabels.Rows(e.RowIndex).Cells(5).Value) Then
+                        If IsDBNull(Me.gridSliceLabels.Rows(e.RowIndex).Cells(5).Value) OrElse IsNothing(Me.gridSliceLabels.Rows(e.RowIndex).Cells(5).Value) Then
                             clrPicker.SelectedColor = Color.White
                         Else
                             clrPicker.SelectedColor = Color.FromName(Me.gridSliceLabels.Rows(e.RowIndex).Cells(5).Value)
@@ -155,6 +155,8 @@ Public Class dlgEditLabels
                 Call UpdateLabelColors()
             End If
         End If
+
+        clrPicker.Dispose()
 
         Me.TopMost = True
 

@@ -239,8 +239,8 @@ Module modSDRSliceLabel
     End Function
 
     ''' <summary>
-    ''' Values are written unquoted, so a label holding a comma comes back with one field too many
-    ''' and fails the column-count check on load.
+    ''' A value holding a comma or a quote is written in quotes, its quotes doubled, so that it
+    ''' loads back as one field.
     ''' </summary>
     Friend Function DataTableToCSV(strFile As String, ByRef dt As DataTable, Optional ByRef ErrMsg As String = "") As Boolean
         Try
@@ -261,7 +261,9 @@ Module modSDRSliceLabel
                 For Each dc As DataColumn In dt.Columns
                     ' A DBNull field becomes an empty string. An empty limit field later fails
                     ' CDbl on load.
-                    sb.Append(separator).Append(row(dc.ColumnName))
+                    Dim field As String = row(dc.ColumnName).ToString
+                    If field.Contains(",") OrElse field.Contains("""") Then field = """" & field.Replace("""", """""") & """"
+                    sb.Append(separator).Append(field)
                     separator = ","
                 Next
                 lines.Add(sb.ToString)
@@ -302,10 +304,11 @@ Module modSDRSliceLabel
             Dim dr As DataRow
             For i As Integer = 1 To lines.Length - 1
                 dr = dt.NewRow
-                Dim cols As String() = Split(lines(i), ",")
+                ' A quoted field may hold commas; its doubled quotes read back as one.
+                Dim cols As String() = New FileIO.TextFieldParser(New IO.StringReader(lines(i))) With {.Delimiters = {","}, .TrimWhiteSpace = False}.ReadFields
                 ' Every data line must split into exactly as many fields as the header. A blank
-                ' line in the middle fails this check.
-                If cols.Length <> hdrs.Length Then
+                ' line in the middle gives no fields and fails this check.
+                If IsNothing(cols) OrElse cols.Length <> hdrs.Length Then
                     Throw New ApplicationException("Invalid CSV file format!")
                 End If
                 For colIndex As Integer = 0 To cols.Length - 1
