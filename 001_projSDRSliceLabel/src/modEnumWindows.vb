@@ -50,7 +50,7 @@ Module modEnumWindows
 	''' Returns False only when the EnumWindows call throws. VisibleWindows then keeps its previous
 	''' contents.
 	''' </summary>
-	Public Function getWindowList(Optional ByVal errorMessage As String = "") As Boolean
+	Public Function getWindowList(Optional ByRef errorMessage As String = "") As Boolean
 		'The module user must check the function return before using variable visibleWindows
 		Dim r, c As Integer
 		Dim CB As MyDelegateCallBack
@@ -63,7 +63,7 @@ Module modEnumWindows
 			EnumWindows(CB, 0)
 		Catch E
 			getWindowList = False
-			errorMessage = errMessage
+			errorMessage = E.Message
 			Exit Function
 		End Try
 		' With no windows this yields an empty array.
