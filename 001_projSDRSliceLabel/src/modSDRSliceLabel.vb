@@ -95,109 +95,123 @@ Module modSDRSliceLabel
     ''' </summary>
     Friend Property AlwaysOnTop As Boolean
         Get
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
-            If IsNothing(regKey) Then
-                Return False
-            Else
-                ' The value is stored as the text "True" or "False", which CBool parses back.
-                Return CBool(regKey.GetValue("AlwaysOnTop", DEFAULT_AlwaysOnTop.ToString))
-            End If
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
+                If IsNothing(regKey) Then
+                    Return False
+                Else
+                    ' The value is stored as the text "True" or "False", which CBool parses back.
+                    Return CBool(regKey.GetValue("AlwaysOnTop", DEFAULT_AlwaysOnTop.ToString))
+                End If
+            End Using
         End Get
         Set(value As Boolean)
             ' CreateSubKey opens the key for writing, creating it on first save.
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
-            regKey.SetValue("AlwaysOnTop", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
+                regKey.SetValue("AlwaysOnTop", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            End Using
         End Set
     End Property
 
     Friend Property AnchorPosition As Point
         Get
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
-            If IsNothing(regKey) Then
-                Return DEFAULT_AnchorPosition
-            Else
-                ' The stored text has the Point.ToString form, e.g. "{X=120,Y=40}".
-                Return StringToPoint(CStr(regKey.GetValue("AnchorPosition", DEFAULT_AnchorPosition.ToString)))
-            End If
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
+                If IsNothing(regKey) Then
+                    Return DEFAULT_AnchorPosition
+                Else
+                    ' The stored text has the Point.ToString form, e.g. "{X=120,Y=40}".
+                    Return StringToPoint(CStr(regKey.GetValue("AnchorPosition", DEFAULT_AnchorPosition.ToString)))
+                End If
+            End Using
         End Get
         Set(value As Point)
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
-            regKey.SetValue("AnchorPosition", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
+                regKey.SetValue("AnchorPosition", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            End Using
         End Set
     End Property
 
     Friend Property AnchorReference As String
         Get
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
-            If IsNothing(regKey) Then
-                Return DEFAULT_AnchorReference
-            Else
-                Return CStr(regKey.GetValue("AnchorReference", DEFAULT_AnchorReference))
-            End If
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
+                If IsNothing(regKey) Then
+                    Return DEFAULT_AnchorReference
+                Else
+                    Return CStr(regKey.GetValue("AnchorReference", DEFAULT_AnchorReference))
+                End If
+            End Using
         End Get
         Set(value As String)
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
-            regKey.SetValue("AnchorReference", value, Microsoft.Win32.RegistryValueKind.String)
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
+                regKey.SetValue("AnchorReference", value, Microsoft.Win32.RegistryValueKind.String)
+            End Using
         End Set
     End Property
 
     Friend Property AnchorToSmartSDR As Boolean
         Get
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
-            If IsNothing(regKey) Then
-                Return False
-            Else
-                Return CBool(regKey.GetValue("AnchorToSmartSDR", DEFAULT_AnchorToSmartSDR.ToString))
-            End If
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
+                If IsNothing(regKey) Then
+                    Return False
+                Else
+                    Return CBool(regKey.GetValue("AnchorToSmartSDR", DEFAULT_AnchorToSmartSDR.ToString))
+                End If
+            End Using
         End Get
         Set(value As Boolean)
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
-            regKey.SetValue("AnchorToSmartSDR", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
+                regKey.SetValue("AnchorToSmartSDR", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            End Using
         End Set
     End Property
 
     Friend Property AutoConnect As Boolean
         Get
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
-            If IsNothing(regKey) Then
-                Return False
-            Else
-                Return CBool(regKey.GetValue("AutoConnect", DEFAULT_AutoConnect.ToString))
-            End If
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
+                If IsNothing(regKey) Then
+                    Return False
+                Else
+                    Return CBool(regKey.GetValue("AutoConnect", DEFAULT_AutoConnect.ToString))
+                End If
+            End Using
         End Get
         Set(value As Boolean)
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
-            regKey.SetValue("AutoConnect", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
+                regKey.SetValue("AutoConnect", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            End Using
         End Set
     End Property
 
     Friend Property DisplayPosition As Point
         Get
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
-            If IsNothing(regKey) Then
-                Return DEFAULT_DisplayPosition
-            Else
-                Return StringToPoint(CStr(regKey.GetValue("DisplayPosition", DEFAULT_DisplayPosition.ToString)))
-            End If
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
+                If IsNothing(regKey) Then
+                    Return DEFAULT_DisplayPosition
+                Else
+                    Return StringToPoint(CStr(regKey.GetValue("DisplayPosition", DEFAULT_DisplayPosition.ToString)))
+                End If
+            End Using
         End Get
         Set(value As Point)
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
-            regKey.SetValue("DisplayPosition", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
+                regKey.SetValue("DisplayPosition", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            End Using
         End Set
     End Property
 
     Friend Property EditPosition As Point
         Get
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
-            If IsNothing(regKey) Then
-                Return DEFAULT_EditPosition
-            Else
-                Return StringToPoint(CStr(regKey.GetValue("EditPosition", DEFAULT_EditPosition.ToString)))
-            End If
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & MyTrademark & "\" & MyName, False)
+                If IsNothing(regKey) Then
+                    Return DEFAULT_EditPosition
+                Else
+                    Return StringToPoint(CStr(regKey.GetValue("EditPosition", DEFAULT_EditPosition.ToString)))
+                End If
+            End Using
         End Get
         Set(value As Point)
-            Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
-            regKey.SetValue("EditPosition", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & MyTrademark & "\" & MyName)
+                regKey.SetValue("EditPosition", value.ToString, Microsoft.Win32.RegistryValueKind.String)
+            End Using
         End Set
     End Property
 
