@@ -5,12 +5,12 @@
 set -e
 cd "$(dirname "$0")"
 dotnet build stubs/SmartSDR/SmartSDR.vbproj -v q
-dotnet build 001_projSDRSliceLabel/src/projSDRSliceLabel.vbproj -v q
+dotnet build projSDRSliceLabel/projSDRSliceLabel.vbproj -v q
 if [ -z "$DISPLAY" ]; then
   export DISPLAY=:99
   Xvfb $DISPLAY -screen 0 1280x1024x24 &
   trap "kill $!" EXIT
 fi
-(sleep 2; mono 001_projSDRSliceLabel/src/bin/Debug/net48/projSDRSliceLabel.exe) &
+(sleep 2; mono projSDRSliceLabel/bin/Debug/net48/projSDRSliceLabel.exe) &
 stubs/SmartSDR/bin/Debug/net48/SmartSDR
 wait
