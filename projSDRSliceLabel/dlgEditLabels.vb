@@ -13,12 +13,12 @@ Public Class dlgEditLabels
         EditPosition = Me.Location
     End Sub
 
-    Private Sub dlgSetup_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub dlgEditLabels_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         bsLabelData.DataSource = LabelData                          'Bind the binding source
         gridSliceLabels.DataSource = bsLabelData                        'Bind the datagridview
 
-        gridSliceLabels.Sort(gridSliceLabels.Columns(0), System.ComponentModel.ListSortDirection.Ascending)
+        gridSliceLabels.Sort(gridSliceLabels.Columns(ColumnIndices.LowLimit), System.ComponentModel.ListSortDirection.Ascending)
 
         UpdateLabelColors()
 
@@ -26,7 +26,7 @@ Public Class dlgEditLabels
 
     End Sub
 
-    Private Sub btnDelete_MouseUp(sender As Object, e As EventArgs) Handles btnDelete.Click
+    Private Sub btnDelete_Click(sender As Object, e As EventArgs) Handles btnDelete.Click
         If MsgBox("Deleted selected label?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "CONFIRM DLETE") = MsgBoxResult.Yes Then
             ' Whole selected rows only, not the blank new row. Nothing reaches the file until Save.
             For Each row As DataGridViewRow In gridSliceLabels.SelectedRows
@@ -75,7 +75,7 @@ Public Class dlgEditLabels
 
             ' Rows from the new binding have no cell colours yet, so the grid is sorted and
             ' coloured again.
-            gridSliceLabels.Sort(gridSliceLabels.Columns(0), System.ComponentModel.ListSortDirection.Ascending)
+            gridSliceLabels.Sort(gridSliceLabels.Columns(ColumnIndices.LowLimit), System.ComponentModel.ListSortDirection.Ascending)
 
             UpdateLabelColors()
 
@@ -122,34 +122,34 @@ Public Class dlgEditLabels
 
         If e.RowIndex > -1 Then
             If e.ColumnIndex > -1 Then
-                ' Indexes follow the column order set in the designer: 3 is LabelText, 4 is
-                ' TextColor and 5 is BackgroundColor. Reordering the columns breaks this.
-                Select Case Me.gridSliceLabels.Columns(e.ColumnIndex).Index
-                    Case Is = 4
+                ' The grid's columns stand in the designer in ColumnIndices order. Reordering
+                ' them breaks this.
+                Select Case e.ColumnIndex
+                    Case ColumnIndices.TextColor
                         ' An empty text colour cell starts the picker at black. An empty
                         ' background colour cell starts it at white.
-                        If IsDBNull(Me.gridSliceLabels.Rows(e.RowIndex).Cells(4).Value) OrElse IsNothing(Me.gridSliceLabels.Rows(e.RowIndex).Cells(4).Value) Then
+                        If IsDBNull(Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.TextColor).Value) OrElse IsNothing(Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.TextColor).Value) Then
                             clrPicker.SelectedColor = Color.Black
                         Else
-                            clrPicker.SelectedColor = Color.FromName(Me.gridSliceLabels.Rows(e.RowIndex).Cells(4).Value)
+                            clrPicker.SelectedColor = Color.FromName(Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.TextColor).Value)
                         End If
                         clrPicker.ShowDialog()
                         If clrPicker.DialogResult = Windows.Forms.DialogResult.OK Then
                             ' The short name is stored so that Color.FromName can read it back
                             ' when the grid is recoloured.
-                            Me.gridSliceLabels.Rows(e.RowIndex).Cells(4).Value = ShortColorName(clrPicker.SelectedColor)
-                            Me.gridSliceLabels.Rows(e.RowIndex).Cells(3).Style.ForeColor = clrPicker.SelectedColor
+                            Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.TextColor).Value = ShortColorName(clrPicker.SelectedColor)
+                            Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.LabelText).Style.ForeColor = clrPicker.SelectedColor
                         End If
-                    Case Is = 5
-                        If IsDBNull(Me.gridSliceLabels.Rows(e.RowIndex).Cells(5).Value) OrElse IsNothing(Me.gridSliceLabels.Rows(e.RowIndex).Cells(5).Value) Then
+                    Case ColumnIndices.BackgroundColor
+                        If IsDBNull(Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.BackgroundColor).Value) OrElse IsNothing(Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.BackgroundColor).Value) Then
                             clrPicker.SelectedColor = Color.White
                         Else
-                            clrPicker.SelectedColor = Color.FromName(Me.gridSliceLabels.Rows(e.RowIndex).Cells(5).Value)
+                            clrPicker.SelectedColor = Color.FromName(Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.BackgroundColor).Value)
                         End If
                         clrPicker.ShowDialog()
                         If clrPicker.DialogResult = Windows.Forms.DialogResult.OK Then
-                            Me.gridSliceLabels.Rows(e.RowIndex).Cells(5).Value = ShortColorName(clrPicker.SelectedColor)
-                            Me.gridSliceLabels.Rows(e.RowIndex).Cells(3).Style.BackColor = clrPicker.SelectedColor
+                            Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.BackgroundColor).Value = ShortColorName(clrPicker.SelectedColor)
+                            Me.gridSliceLabels.Rows(e.RowIndex).Cells(ColumnIndices.LabelText).Style.BackColor = clrPicker.SelectedColor
                         End If
                 End Select
                 Call UpdateLabelColors()
@@ -204,7 +204,7 @@ Public Class dlgEditLabels
 
     End Sub
 
-    Private Function MouseIsOverControl(ByVal ctrl As Control)
+    Private Function MouseIsOverControl(ByVal ctrl As Control) As Boolean
 
         ' MousePosition is in screen coordinates. It is converted so the test works whether the
         ' event came from the form or the label.
@@ -230,29 +230,22 @@ Public Class dlgEditLabels
     End Function
 
     ''' <summary>
-    ''' The colour names in cells 4 and 5 are applied to label cell 3. An empty colour cell leaves
-    ''' that style unchanged.
+    ''' The colour names in the TextColor and BackgroundColor cells are applied to the LabelText
+    ''' cell. An empty colour cell leaves that style unchanged.
     ''' </summary>
     Private Sub UpdateLabelColors()
-
-        Dim strFX As String = "White"
-        Dim strTX As String = "Black"
 
         For rowidx As Integer = 0 To Me.gridSliceLabels.Rows.Count - 1
 
             ' Rows whose colour cells hold Nothing are skipped.
-            If Not IsNothing(Me.gridSliceLabels.Rows(rowidx).Cells(4).Value) And Not IsNothing(Me.gridSliceLabels.Rows(rowidx).Cells(5).Value) Then
+            If Not IsNothing(Me.gridSliceLabels.Rows(rowidx).Cells(ColumnIndices.TextColor).Value) And Not IsNothing(Me.gridSliceLabels.Rows(rowidx).Cells(ColumnIndices.BackgroundColor).Value) Then
 
-                If (IsDBNull(Me.gridSliceLabels.Rows(rowidx).Cells(4).Value)) Then
-                    strTX = "Black"
-                Else
-                    Me.gridSliceLabels.Rows(rowidx).Cells(3).Style.ForeColor = Color.FromName(Me.gridSliceLabels.Rows(rowidx).Cells(4).Value)
+                If Not IsDBNull(Me.gridSliceLabels.Rows(rowidx).Cells(ColumnIndices.TextColor).Value) Then
+                    Me.gridSliceLabels.Rows(rowidx).Cells(ColumnIndices.LabelText).Style.ForeColor = Color.FromName(Me.gridSliceLabels.Rows(rowidx).Cells(ColumnIndices.TextColor).Value)
                 End If
 
-                If (IsDBNull(Me.gridSliceLabels.Rows(rowidx).Cells(5).Value)) Then
-                    strFX = "White"
-                Else
-                    Me.gridSliceLabels.Rows(rowidx).Cells(3).Style.BackColor = Color.FromName(Me.gridSliceLabels.Rows(rowidx).Cells(5).Value)
+                If Not IsDBNull(Me.gridSliceLabels.Rows(rowidx).Cells(ColumnIndices.BackgroundColor).Value) Then
+                    Me.gridSliceLabels.Rows(rowidx).Cells(ColumnIndices.LabelText).Style.BackColor = Color.FromName(Me.gridSliceLabels.Rows(rowidx).Cells(ColumnIndices.BackgroundColor).Value)
                 End If
 
             End If
