@@ -178,7 +178,6 @@ Module modData
 	''' </summary>
 	Friend Function GetDataSetValue(ByRef ds As DataSet, ByVal strTable As String, ByVal strIndexColumn As String, ByVal strIndexValue As String, ByVal strValueColumn As String, ByRef strValue As String, Optional ByVal strDefault As String = Nothing, Optional ByRef ErrMsg As String = "") As Boolean
 		Try
-			Dim strFilter As String = strIndexColumn & " = '" & Replace(strIndexValue, "'", "''") & "'"
 			' Apostrophes in the index value are doubled for the filter syntax; the column name is
 			' inserted as is. Only the first matching row is read.
 			Dim rows() As DataRow = ds.Tables(strTable).Select(strIndexColumn & " = '" & Replace(strIndexValue, "'", "''") & "'")

@@ -16,8 +16,8 @@ Module modEnumWindows
 		Dim Title As String
 	End Structure
 
-	Public Declare Function EnumWindows Lib "user32" Alias "EnumWindows" (ByVal x As MyDelegateCallBack, ByVal y As Integer) As Integer
-	Public Declare Auto Function GetWindowText Lib "user32" Alias "GetWindowText" (ByVal hWnd As IntPtr, ByVal lpClassName As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
+	Public Declare Function EnumWindows Lib "user32" Alias "EnumWindows" (ByVal lpEnumFunc As MyDelegateCallBack, ByVal lParam As Integer) As Integer
+	Public Declare Auto Function GetWindowText Lib "user32" Alias "GetWindowText" (ByVal hWnd As IntPtr, ByVal lpString As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
 	Public Declare Function IsWindowVisible Lib "user32" Alias "IsWindowVisible" (ByVal hwnd As IntPtr) As Boolean
 	Public Declare Function IsIconic Lib "user32" Alias "IsIconic" (ByVal hwnd As IntPtr) As Boolean
 	Public Declare Function GetWindowRect Lib "user32" Alias "GetWindowRect" (ByVal hWnd As IntPtr, ByRef lpRect As RECT) As Boolean
@@ -83,7 +83,7 @@ Module modEnumWindows
 	''' </summary>
 	Friend Function GetZorder(ByVal hWnd As IntPtr, ByRef z As Integer) As Boolean
 		Dim c As Integer
-		For c = 0 To CType(VisibleWindows.Length - 1, Integer)
+		For c = 0 To VisibleWindows.Length - 1
 			If VisibleWindows(c).hWnd = hWnd Then
 				z = c
 				Return True
@@ -97,7 +97,7 @@ Module modEnumWindows
 	''' </summary>
 	Friend Function GetZorder(ByVal strTitle As String, ByRef z As Integer) As Boolean
 		Dim c As Integer
-		For c = 0 To CType(VisibleWindows.Length - 1, Integer)
+		For c = 0 To VisibleWindows.Length - 1
 			If VisibleWindows(c).Title = strTitle Then
 				z = c
 				Return True
